@@ -1,0 +1,6 @@
+Namespace POSMySQL.POSControl
+
+    Public Class CDBUtil
+    End Class
+
+End Namespace
