@@ -21,17 +21,18 @@ Partial Public Class Inventory_ImportVendor
     Protected Sub btnUpload_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnUpload.Click
         Dim Conn As String = String.Empty
         If FileUpload1.HasFile Then
-            Dim FileName As String = Path.GetFileName(FileUpload1.PostedFile.FileName)
             Dim Extension As String = Path.GetExtension(FileUpload1.PostedFile.FileName)
+            Dim FileName As String = Guid.NewGuid().ToString() + Extension
             Dim FolderPath As String = Server.MapPath("~/App_Data/" + FileName)
-
-            FileUpload1.SaveAs(FolderPath)
 
             If Extension = ".xls" Then
                 Conn = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & FolderPath & ";Extended Properties=""Excel 8.0;HDR=Yes;IMEX=2"""
             ElseIf Extension = ".xlsx" Then
                 Conn = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & FolderPath & ";Extended Properties=""Excel 12.0;HDR=Yes;IMEX=2"""
             End If
+            If Conn = String.Empty Then Exit Sub
+
+            FileUpload1.SaveAs(FolderPath)
 
             Dim olecon As New OleDbConnection(Conn)
             Dim oleExcel As New OleDbCommand
@@ -42,12 +43,15 @@ Partial Public Class Inventory_ImportVendor
             Dim dt As New DataTable
 
             olecon.Open()
-            Dim schemaTable As DataTable = olecon.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, Nothing)
-            Dim sheet1 As String = schemaTable.Rows(0)("Table_Name").ToString()
-            oleExcel.CommandText = "SELECT * FROM [" & sheet1 & "]"
-            oleda.SelectCommand = oleExcel
-            oleda.Fill(dt)
-            olecon.Close()
+            Try
+                Dim schemaTable As DataTable = olecon.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, Nothing)
+                Dim sheet1 As String = schemaTable.Rows(0)("Table_Name").ToString()
+                oleExcel.CommandText = "SELECT * FROM [" & sheet1 & "]"
+                oleda.SelectCommand = oleExcel
+                oleda.Fill(dt)
+            Finally
+                olecon.Close()
+            End Try
 
             GridView1.DataSource = dt
             GridView1.DataBind()
@@ -59,14 +63,14 @@ Partial Public Class Inventory_ImportVendor
                 ErrorMsg.Append("VALUES(" & ii & ",1,1,'" & SqlText(dt.Rows(i)("VendorName")) & "','" & SqlText(dt.Rows(i)("VendorCode")) & "','" & SqlText(dt.Rows(i)("VendorFirstName")) & "','" & SqlText(dt.Rows(i)("VendorLastName")) & "','" & SqlText(dt.Rows(i)("VendorAddress1")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorAddress2")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorCity")) & "'," &
-                                " " & dt.Rows(i)("VendorProvince") & "," &
+                                " " & SqlNumber(dt.Rows(i)("VendorProvince")) & "," &
                                 " '" & SqlText(dt.Rows(i)("VendorZipCode")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorTelephone")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorFax")) & "',2," &
-                                " " & dt.Rows(i)("VendorCreditDay") & "," &
+                                " " & SqlNumber(dt.Rows(i)("VendorCreditDay")) & "," &
                                 CLRUtility.Utilitys.FormatDateTime(Date.Now) & "," &
                                 CLRUtility.Utilitys.FormatDateTime(Date.Now) & "," &
-                                dt.Rows(i)("defaulttaxtype") & ");" & vbNewLine)
+                                SqlNumber(dt.Rows(i)("defaulttaxtype")) & ");" & vbNewLine)
             Next
             myTable.InnerHtml = Server.HtmlEncode(ErrorMsg.ToString())
             CLRUtility.Utilitys.WriteErrorLogFile("D:\", "Vendor", ErrorMsg.ToString, "VendorInfo")
@@ -78,6 +82,13 @@ Partial Public Class Inventory_ImportVendor
             Return ""
         End If
         Return CStr(value).Replace("'", "''")
+    End Function
+
+    Private Function SqlNumber(ByVal value As Object) As String
+        If value Is Nothing OrElse IsDBNull(value) Then
+            Return "NULL"
+        End If
+        Return CStr(value)
     End Function
 
 End Class

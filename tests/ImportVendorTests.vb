@@ -34,6 +34,14 @@ Public Class ImportVendorTests
         Assert.DoesNotContain("INSERT INTO", page)
     End Sub
 
+    <Fact>
+    Public Sub UploadingAFileThatIsNoSheetNeitherSavesNorReadsIt()
+        Dim page As String = Upload(Path.Combine(Root, "tests", "Tests.vbproj"))
+        Assert.Contains("name=""btnUpload""", page)
+        Assert.DoesNotContain("INSERT INTO", page)
+        Assert.False(File.Exists(Path.Combine(Root, "src", "App_Data", "Tests.vbproj")))
+    End Sub
+
     <Theory>
     <InlineData("vendors.xls")>
     <InlineData("vendors.xlsx")>
@@ -45,8 +53,10 @@ Public Class ImportVendorTests
         Dim quotedDate As String = "'\d{4}-\d\d-\d\d \d\d:\d\d:\d\d'"
         Assert.Equal(2, Regex.Matches(statements, "INSERT INTO vendors\(").Count)
         Assert.Matches("VALUES\(1,1,1,'O''Brien Supplies','V001','Sean','O''Brien','12 Main St', '', 'Bangkok', 10, '10110', '021234567', '021234568',2, 30," & quotedDate & "," & quotedDate & ",1\);", statements)
-        Assert.Matches("VALUES\(2,1,1,'Siam Foods',.*, 45," & quotedDate & "," & quotedDate & ",2\);", statements)
+        'Empty province, credit day and tax type cells.
+        Assert.Matches("VALUES\(2,1,1,'Siam Foods',.*, NULL, '11000',.*,2, NULL," & quotedDate & "," & quotedDate & ",NULL\);", statements)
         Assert.Contains(statements, File.ReadAllText(Path.Combine(Root, "D:\", "Vendor.log")))
+        Assert.False(File.Exists(Path.Combine(Root, "src", "App_Data", sheet)))
     End Sub
 
 End Class
