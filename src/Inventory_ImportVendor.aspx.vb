@@ -56,11 +56,9 @@ Partial Public Class Inventory_ImportVendor
             GridView1.DataSource = dt
             GridView1.DataBind()
             Dim ErrorMsg As New System.Text.StringBuilder
-            Dim ii As Integer = 0
             For i As Integer = 0 To dt.Rows.Count - 1
                 ErrorMsg.Append("INSERT INTO vendors(vendorid,vendorgroupid,shopid,vendorname,vendorcode,VendorFirstName,VendorLastName,vendoraddress1,vendoraddress2,vendorcity,VendorProvince,vendorzipcode,VendorTelephone,vendorfax,VendorTermOfPayment,VendorCreditDay,insertdate,updatedate,defaulttaxtype)")
-                ii = i + 1
-                ErrorMsg.Append("VALUES(" & ii & ",1,1,'" & SqlText(dt.Rows(i)("VendorName")) & "','" & SqlText(dt.Rows(i)("VendorCode")) & "','" & SqlText(dt.Rows(i)("VendorFirstName")) & "','" & SqlText(dt.Rows(i)("VendorLastName")) & "','" & SqlText(dt.Rows(i)("VendorAddress1")) & "'," &
+                ErrorMsg.Append("VALUES(" & (i + 1) & ",1,1,'" & SqlText(dt.Rows(i)("VendorName")) & "','" & SqlText(dt.Rows(i)("VendorCode")) & "','" & SqlText(dt.Rows(i)("VendorFirstName")) & "','" & SqlText(dt.Rows(i)("VendorLastName")) & "','" & SqlText(dt.Rows(i)("VendorAddress1")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorAddress2")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorCity")) & "'," &
                                 " " & SqlNumber(dt.Rows(i)("VendorProvince")) & "," &
