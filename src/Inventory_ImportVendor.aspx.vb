@@ -55,10 +55,10 @@ Partial Public Class Inventory_ImportVendor
 
             GridView1.DataSource = dt
             GridView1.DataBind()
-            Dim ErrorMsg As New System.Text.StringBuilder
+            Dim InsertSql As New System.Text.StringBuilder
             For i As Integer = 0 To dt.Rows.Count - 1
-                ErrorMsg.Append("INSERT INTO vendors(vendorid,vendorgroupid,shopid,vendorname,vendorcode,VendorFirstName,VendorLastName,vendoraddress1,vendoraddress2,vendorcity,VendorProvince,vendorzipcode,VendorTelephone,vendorfax,VendorTermOfPayment,VendorCreditDay,insertdate,updatedate,defaulttaxtype)")
-                ErrorMsg.Append("VALUES(" & (i + 1) & ",1,1,'" & SqlText(dt.Rows(i)("VendorName")) & "','" & SqlText(dt.Rows(i)("VendorCode")) & "','" & SqlText(dt.Rows(i)("VendorFirstName")) & "','" & SqlText(dt.Rows(i)("VendorLastName")) & "','" & SqlText(dt.Rows(i)("VendorAddress1")) & "'," &
+                InsertSql.Append("INSERT INTO vendors(vendorid,vendorgroupid,shopid,vendorname,vendorcode,VendorFirstName,VendorLastName,vendoraddress1,vendoraddress2,vendorcity,VendorProvince,vendorzipcode,VendorTelephone,vendorfax,VendorTermOfPayment,VendorCreditDay,insertdate,updatedate,defaulttaxtype)")
+                InsertSql.Append("VALUES(" & (i + 1) & ",1,1,'" & SqlText(dt.Rows(i)("VendorName")) & "','" & SqlText(dt.Rows(i)("VendorCode")) & "','" & SqlText(dt.Rows(i)("VendorFirstName")) & "','" & SqlText(dt.Rows(i)("VendorLastName")) & "','" & SqlText(dt.Rows(i)("VendorAddress1")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorAddress2")) & "'," &
                                 " '" & SqlText(dt.Rows(i)("VendorCity")) & "'," &
                                 " " & SqlNumber(dt.Rows(i)("VendorProvince")) & "," &
@@ -70,8 +70,8 @@ Partial Public Class Inventory_ImportVendor
                                 CLRUtility.Utilitys.FormatDateTime(Date.Now) & "," &
                                 SqlNumber(dt.Rows(i)("defaulttaxtype")) & ");" & vbNewLine)
             Next
-            myTable.InnerHtml = Server.HtmlEncode(ErrorMsg.ToString())
-            CLRUtility.Utilitys.WriteErrorLogFile("D:\", "Vendor", ErrorMsg.ToString, "VendorInfo")
+            myTable.InnerHtml = Server.HtmlEncode(InsertSql.ToString())
+            CLRUtility.Utilitys.WriteErrorLogFile("D:\", "Vendor", InsertSql.ToString, "VendorInfo")
         End If
     End Sub
 
